@@ -111,7 +111,6 @@ Public Class mFrmRptPrint
         Dim fntTitle As New Font("IPAGothic", 14, FontStyle.Bold)
         Dim fnt As New Font("IPAGothic", 7)
         Dim intTotal As Integer = gdtbMain.Rows.Count
-        Dim decTotal(16) As Decimal
 
         g.DrawString("( " & gHeaderTitle & " )", fntTitle, Brushes.Black, 40, 30)
         sub欄描画(g, fnt, 16, 36, Format(intPage + 1) & " / " & Format(fnc頁数()) & " 頁", True)
@@ -136,29 +135,27 @@ Public Class mFrmRptPrint
         g.DrawLine(Pens.Black, 40, intY + 16, 1129, intY + 16)
 
         '明細（最終頁のあとに合計行）
-        For Each row As DataRow In gdtbMain.Rows
-            Dim decRow() As Decimal = fnc行金額(row)
-            For intC As Integer = 2 To 16
-                decTotal(intC) += decRow(intC)
-            Next
-        Next
         For intR As Integer = intPage * mint行数 To Math.Min(intTotal, (intPage + 1) * mint行数 - 1)
             intY += 16
+            Dim decRow(16) As Decimal
             If intR = intTotal Then
-                sub欄描画(g, fnt, 1, intY, "※※　合計　※※", False)
-                For intC As Integer = 2 To 16
-                    sub欄描画(g, fnt, intC, intY, Format(decTotal(intC), "#,##0"), True)
+                For Each row As DataRow In gdtbMain.Rows
+                    Dim decOne() As Decimal = fnc行金額(row)
+                    For intC As Integer = 2 To 16
+                        decRow(intC) += decOne(intC)
+                    Next
                 Next
+                sub欄描画(g, fnt, 1, intY, "※※　合計　※※", False)
                 g.DrawLine(Pens.Black, 40, intY + 16, 1129, intY + 16)
             Else
                 Dim row As DataRow = gdtbMain.Rows(intR)
-                Dim decRow() As Decimal = fnc行金額(row)
+                decRow = fnc行金額(row)
                 sub欄描画(g, fnt, 0, intY, Format(row("KYAKUCD"), "0"), True)
                 sub欄描画(g, fnt, 1, intY, CStr(row("KYAKUNM")), False)
-                For intC As Integer = 2 To 16
-                    sub欄描画(g, fnt, intC, intY, Format(decRow(intC), "#,##0"), True)
-                Next
             End If
+            For intC As Integer = 2 To 16
+                sub欄描画(g, fnt, intC, intY, Format(decRow(intC), "#,##0"), True)
+            Next
         Next
     End Sub
 
