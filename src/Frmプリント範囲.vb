@@ -252,6 +252,7 @@ Public Class Frmプリント範囲
         ElseIf strText = "" OrElse strText Like "*[!0-9]*" Then
             Return "数字で入力してください。"
         End If
+        subTo複写(txt)
         '範囲（From ≦ To）
         If gudt項目Data(intI).mintToTxtFlag = 1 AndAlso (Not Me.Visible OrElse mtxtTo(intI).Visible) AndAlso
             Val(Replace(mtxtFrom(intI).Text, "/", "")) > Val(Replace(mtxtTo(intI).Text, "/", "")) Then
@@ -259,6 +260,12 @@ Public Class Frmプリント範囲
         End If
         Return ""
     End Function
+
+    'CopyFlag 1 の項目は、取った From の値を To へ写す
+    Private Sub subTo複写(ByVal txt As NnsTextBox.NnsTextBox)
+        Dim intI As Integer = (txt.Tag + 1) \ 2
+        If txt Is mtxtFrom(intI) AndAlso gudt項目Data(intI).mintCopyFlag = 1 Then mtxtTo(intI).Text = txt.Text
+    End Sub
 
     Private Sub sub選択変更(ByVal sender As Object, ByVal e As EventArgs)
         Dim intG As Integer = sender.Tag \ 10, intK As Integer = sender.Tag Mod 10
@@ -293,6 +300,8 @@ Public Class Frmプリント範囲
 
     Private Sub sub機能キー(ByVal intKey As Integer)
         If Not Fkey(intKey) Then Exit Sub
+        'カーソルのある項目は、離れる時と同じに確定してから
+        If TypeOf Me.ActiveControl Is NnsTextBox.NnsTextBox Then fnc入力確定(Me.ActiveControl)
         'キー処理中は入力チェックしない（呼出し元が処理後に戻す）
         mblnChk_Cancel = True
         If intKey = 13 Then
@@ -341,7 +350,9 @@ Public Class Frmプリント範囲
     End Sub
 
     Private Sub sub店舗選択(ByVal cbo As ComboBox, ByVal txt As NnsTextBox.NnsTextBox)
-        If cbo.SelectedIndex >= 0 Then txt.Text = gdtbTenpo.Rows(cbo.SelectedIndex)("CD")
+        If cbo.SelectedIndex < 0 Then Exit Sub
+        txt.Text = gdtbTenpo.Rows(cbo.SelectedIndex)("CD")
+        subTo複写(txt)
     End Sub
 
     Public Function fncTenpo_Nm_Get(ByVal intCd As Integer) As String

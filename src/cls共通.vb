@@ -142,10 +142,11 @@ Public Class cls共通
         End Try
     End Sub
 
+    'strText に行末を付けて書く（行末で終わる時は付け足さない）
     Public Function pfcCSV_Write_Item(ByVal strPGMID As String, ByVal blnAppend As Boolean, ByVal strText As String) As Boolean
         Try
             Using sw As New StreamWriter(mstrCSV_Write_File_Name, blnAppend, Shift_JIS)
-                sw.WriteLine(strText)
+                sw.Write(If(strText.EndsWith(vbNewLine), strText, strText & vbNewLine))
             End Using
             Return True
         Catch

@@ -93,9 +93,9 @@ Public Class ReceivablesReportTests
         Assert.True(CallPrivate(App.Form, "fncCSV_Write_Item"))
         Dim strLines() As String = File.ReadAllLines(strFile, Shift_JIS)
         Assert.Equal("売掛管理表(H0932QF)", strLines(0))
-        Assert.Equal("得意先,得意先名,繰越残高,総売上,消費税,現金,,,,,,,,,手数料,残高", strLines(2))
-        Assert.Equal("2,得意先2,1000,2000,200,300,0,0,0,0,0,0,0,0,50,2850,", strLines(4))
-        Assert.Equal(5, strLines.Length)
+        Assert.Equal("得意先,得意先名,繰越残高,総売上,消費税,現金,,,,,,,,,手数料,残高", strLines(1))
+        Assert.Equal("2,得意先2,1000,2000,200,300,0,0,0,0,0,0,0,0,50,2850,", strLines(3))
+        Assert.Equal(4, strLines.Length)
     End Sub
 
     <Fact>
@@ -196,11 +196,40 @@ Public Class ReceivablesReportTests
     End Sub
 
     <Fact>
+    Public Sub InStoreMode3TheStoreTakenIsCopiedIntoTheHiddenToBox()
+        gintSyoriTenpo = 3
+        App.Form.gFrmプリント範囲_ShownGo()
+        With gFrmプリント範囲
+            .txt店舗From.Text = "3"
+            Assert.True(.fnc入力確定(.txt店舗From))
+            Assert.Equal("3", .txt店舗To.Text)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub AFunctionKeyFirstConfirmsTheBoxBeingTyped()
+        Dim strAtKey As String = ""
+        Dim hnd As Frmプリント範囲.Frmプリント範囲_OutEventHandler = Sub(e) strAtKey = gFrmプリント範囲.txt日付From.Text
+        With gFrmプリント範囲
+            .txtレポートFrom.Text = "16"
+            .fnc入力確定(.txtレポートFrom)
+            .ActiveControl = .txtレポートFrom
+            .txtレポートFrom.Text = "20"
+            .Fkey(8) = True
+            AddHandler .Frmプリント範囲_Out, hnd
+            CallPrivate(gFrmプリント範囲, "ProcessCmdKey", New Message, Keys.F8)
+            RemoveHandler .Frmプリント範囲_Out, hnd
+            .mblnChk_Cancel = False
+        End With
+        Assert.Equal("2026/11/20", strAtKey)
+    End Sub
+
+    <Fact>
     Public Sub ARangeWithFromAboveToIsRefusedAndBlocksTheOutputs()
         With gFrmプリント範囲
-            .txt得意先To.Text = "100"
             .txt得意先From.Text = "5000"
-            Assert.False(.fnc入力確定(.txt得意先From))
+            .txt得意先To.Text = "100"
+            Assert.False(.fnc入力確定(.txt得意先To))
             Assert.True(.mblnERR_On)
             Assert.False(CallPrivate(App.Form, "Fnc実行条件チェック"))
         End With
