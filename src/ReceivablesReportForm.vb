@@ -553,7 +553,7 @@ Public Class ReceivablesReportForm
 
                 gFrm買掛売掛明細.mtrnOracle.Commit()
             Else
-
+                gFrm買掛売掛明細.mtrnOracle.Rollback()
                 FncKUURkanri_Delete = False
             End If
 
@@ -608,6 +608,8 @@ Public Class ReceivablesReportForm
             ' The transaction is committed only when both the insert and the date update succeed.
             If FncKAURKAN_Set_前残 Then
                 .mtrnOracle.Commit()
+            Else
+                .mtrnOracle.Rollback()
             End If
 
         End With

@@ -155,6 +155,23 @@ Public Class ReceivablesReportTests
         Assert.Equal({"締日データがありませんでした。"}, lstMsg)
     End Sub
 
+    ' A failed delete (KAURKAN) or date update (URZAN) of the work table must not leave its
+    ' transaction open on the connection, or every later run fails.
+    <Theory>
+    <InlineData("KAURKAN")>
+    <InlineData("URZAN")>
+    Public Sub AFailedWorkTableStepIsRolledBackSoTheNextRunWorks(ByVal strTable As String)
+        Dim blnResult As Boolean = True
+        Exec("RENAME TABLE " & strTable & " TO " & strTable & "_X")
+        Try
+            MessagesOf(Sub() blnResult = Query())
+        Finally
+            Exec("RENAME TABLE " & strTable & "_X TO " & strTable)
+        End Try
+        Assert.False(blnResult)
+        Assert.True(Query())
+    End Sub
+
     <Fact>
     Public Sub ConfirmingTheClosingDaySetsTheClosingDateAndRefusesDaysAbove28()
         With gFrmプリント範囲
