@@ -1131,14 +1131,14 @@ Public Class ReceivablesReportForm
     End Function
     Private Sub Sub伝票合計取得_Set(ByVal intType As Integer, ByVal dROW As DataRow)
 
-        Dim intFreeKey(0) As Object
+        Dim FreeKey(0) As Object
         Dim lngFreeKey As Long
         Dim ROW As DataRow
 
         ' The code is converted to Long to match the Int64 key column TOKUI.
         lngFreeKey = dROW("GKAYKU")
-        intFreeKey(0) = lngFreeKey
-        ROW = gdtbTokui.Rows.Find(intFreeKey)
+        FreeKey(0) = lngFreeKey
+        ROW = gdtbTokui.Rows.Find(FreeKey)
         ' Amounts for a GKAYKU that is not among the selected customers are dropped.
         If ROW Is Nothing Then Exit Sub
         Call subMain_Update_伝票合計(intType, ROW, dROW)
@@ -1291,12 +1291,12 @@ Public Class ReceivablesReportForm
     Private Sub Sub前残データ_Set(ByVal dROW As DataRow)
 
         Dim lngFreeKey As Long
-        Dim intFreeKey(0) As Object
+        Dim FreeKey(0) As Object
         Dim ROW As DataRow
 
         lngFreeKey = dROW("GKAYKU")
-        intFreeKey(0) = lngFreeKey
-        ROW = gdtbTokui.Rows.Find(intFreeKey)
+        FreeKey(0) = lngFreeKey
+        ROW = gdtbTokui.Rows.Find(FreeKey)
         If ROW Is Nothing Then Exit Sub
         Call subMain_Update_前残(ROW, dROW)
 
@@ -1320,7 +1320,7 @@ Public Class ReceivablesReportForm
         Dim dtbTmp As DataTable = New DataTable
         Dim intRecCnt As Integer
 
-        Dim intFreeKey(0) As Object
+        Dim FreeKey(0) As Object
         Dim Alt_ROW As DataRow
         Dim ROW_T As DataRow
 
@@ -1346,8 +1346,8 @@ Public Class ReceivablesReportForm
 
                         ROW_T = dtbTmp.Rows(intRecCnt)
 
-                        intFreeKey(0) = ROW_T("TOKUI")
-                        Alt_ROW = gdtbTokui.Rows.Find(intFreeKey)
+                        FreeKey(0) = ROW_T("TOKUI")
+                        Alt_ROW = gdtbTokui.Rows.Find(FreeKey)
 
                         ' A customer returned twice is added only once. EDATE records the entered
                         ' end date.
@@ -1608,9 +1608,9 @@ Public Class ReceivablesReportForm
     Private Sub subSeheet_Data_set()
 
         Dim i As Integer
-        Dim dblNyukin As Decimal = 0
+        Dim decNyukin As Decimal = 0
         Dim intRecCnt As Integer
-        Dim intTotal(15) As Decimal
+        Dim decTotal(15) As Decimal
         Dim ROW As DataRow
 
         With ExcelBook.Sheets(0)
@@ -1620,25 +1620,25 @@ Public Class ReceivablesReportForm
                 ROW = gdtbMain.Rows(intRecCnt)
 
                 '入金合計
-                dblNyukin = CDec(ROW("NYU_01")) + CDec(ROW("NYU_02")) + CDec(ROW("NYU_03")) + CDec(ROW("NYU_04")) + _
+                decNyukin = CDec(ROW("NYU_01")) + CDec(ROW("NYU_02")) + CDec(ROW("NYU_03")) + CDec(ROW("NYU_04")) + _
                     CDec(ROW("NYU_05")) + CDec(ROW("NYU_06")) + CDec(ROW("NYU_07")) + CDec(ROW("NYU_08")) + CDec(ROW("NYU_09")) + CDec(ROW("NYU_10"))
 
-                intTotal(1) = intTotal(1) + CDec(ROW("ZENZAN"))
-                intTotal(2) = intTotal(2) + CDec(ROW("URI"))
-                intTotal(3) = intTotal(3) + CDec(ROW("TAX"))
+                decTotal(1) = decTotal(1) + CDec(ROW("ZENZAN"))
+                decTotal(2) = decTotal(2) + CDec(ROW("URI"))
+                decTotal(3) = decTotal(3) + CDec(ROW("TAX"))
 
-                intTotal(4) = intTotal(4) + CDec(ROW("NYU_01"))
-                intTotal(5) = intTotal(5) + CDec(ROW("NYU_02"))
-                intTotal(6) = intTotal(6) + CDec(ROW("NYU_03"))
-                intTotal(7) = intTotal(7) + CDec(ROW("NYU_04"))
-                intTotal(8) = intTotal(8) + CDec(ROW("NYU_05"))
-                intTotal(9) = intTotal(9) + CDec(ROW("NYU_06"))
-                intTotal(10) = intTotal(10) + CDec(ROW("NYU_07"))
-                intTotal(11) = intTotal(11) + CDec(ROW("NYU_08"))
-                intTotal(12) = intTotal(12) + CDec(ROW("NYU_09"))
-                intTotal(13) = intTotal(13) + CDec(ROW("NYU_10"))
-                intTotal(14) = intTotal(14) + dblNyukin
-                intTotal(15) = intTotal(15) + CDec(ROW("ZAN"))
+                decTotal(4) = decTotal(4) + CDec(ROW("NYU_01"))
+                decTotal(5) = decTotal(5) + CDec(ROW("NYU_02"))
+                decTotal(6) = decTotal(6) + CDec(ROW("NYU_03"))
+                decTotal(7) = decTotal(7) + CDec(ROW("NYU_04"))
+                decTotal(8) = decTotal(8) + CDec(ROW("NYU_05"))
+                decTotal(9) = decTotal(9) + CDec(ROW("NYU_06"))
+                decTotal(10) = decTotal(10) + CDec(ROW("NYU_07"))
+                decTotal(11) = decTotal(11) + CDec(ROW("NYU_08"))
+                decTotal(12) = decTotal(12) + CDec(ROW("NYU_09"))
+                decTotal(13) = decTotal(13) + CDec(ROW("NYU_10"))
+                decTotal(14) = decTotal(14) + decNyukin
+                decTotal(15) = decTotal(15) + CDec(ROW("ZAN"))
 
                 ' Codes are written as Double. Thirteen-digit codes fit exactly, because Double
                 ' holds every integer up to about 9.0e15.
@@ -1660,7 +1660,7 @@ Public Class ReceivablesReportForm
                 .Cell(intRecCnt + 6, 13).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_09"))))
                 .Cell(intRecCnt + 6, 14).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_10"))))
 
-                .Cell(intRecCnt + 6, 15).SetValue(System.Convert.ToDouble(dblNyukin))
+                .Cell(intRecCnt + 6, 15).SetValue(System.Convert.ToDouble(decNyukin))
                 .Cell(intRecCnt + 6, 16).SetValue(System.Convert.ToDouble(CDec(ROW("ZAN"))))
 
             Next
@@ -1668,10 +1668,10 @@ Public Class ReceivablesReportForm
             intRecCnt = gdtbMain.Rows.Count + 6
             .Cell(intRecCnt, 1).SetValue("※※　合計　※※")
 
-            ' intTotal(i) goes to column i+1: intTotal(1), the ZENZAN total, lands in column 2,
-            ' and intTotal(15), the ZAN total, in column 16. Index 0 is unused.
+            ' decTotal(i) goes to column i+1: decTotal(1), the ZENZAN total, lands in column 2,
+            ' and decTotal(15), the ZAN total, in column 16. Index 0 is unused.
             For i = 1 To 15
-                .Cell(intRecCnt, i + 1).SetValue(System.Convert.ToDouble(intTotal(i)))
+                .Cell(intRecCnt, i + 1).SetValue(System.Convert.ToDouble(decTotal(i)))
             Next
 
 
@@ -1969,7 +1969,7 @@ Public Class ReceivablesReportForm
         Dim strSort As String = " KYAKUCD  "
         Dim dtmSyori As DateTime
         Dim blnFlag As Boolean
-        Dim dtmWork As DataTable
+        Dim dtbWork As DataTable
 
         Dim dv_Main_Data As DataView
         Dim drv_Main_Data As DataRowView
@@ -2156,7 +2156,7 @@ Public Class ReceivablesReportForm
                 ' The sorted view is copied into a clone, which keeps the schema and primary key.
                 ' The clone replaces gdtbMain so that the printers and exporters, which read by
                 ' row index, see the rows in KYAKUCD order.
-                dtmWork = gdtbMain.Clone
+                dtbWork = gdtbMain.Clone
 
 
                 '列名を指定
@@ -2164,12 +2164,12 @@ Public Class ReceivablesReportForm
 
                 For Each drv_Main_Data In dv_Main_Data
 
-                    dtmWork.ImportRow(drv_Main_Data.Row)
+                    dtbWork.ImportRow(drv_Main_Data.Row)
 
                 Next
 
                 gdtbMain.Clear()
-                gdtbMain = dtmWork
+                gdtbMain = dtbWork
 
             End If
 
@@ -2640,11 +2640,11 @@ Public Class ReceivablesReportForm
                     If Fnc実行条件チェック() Then
                         If Fnc問合せ実行処理() Then
 
-                            Dim strVal As New mFrmRptPrint
+                            Dim frmRpt As New mFrmRptPrint
                             gintPrintType = 1
-                            strVal.ShowDialog()
+                            frmRpt.ShowDialog()
 
-                            strVal = Nothing
+                            frmRpt = Nothing
                         End If
 
                     End If
@@ -2653,12 +2653,12 @@ Public Class ReceivablesReportForm
                     If Fnc実行条件チェック() Then
                         If Fnc問合せ実行処理() Then
 
-                            Dim strVal As New mFrmRptPrint
+                            Dim frmRpt As New mFrmRptPrint
                             gintPrintType = 2
 
-                            strVal.ShowDialog()
+                            frmRpt.ShowDialog()
 
-                            strVal = Nothing
+                            frmRpt = Nothing
                         End If
 
                     End If
@@ -2678,11 +2678,11 @@ Public Class ReceivablesReportForm
                             ' 0).
                             intStatus = Me.subPDFFile_Out
                             If intStatus = 0 Then
-                                Dim strVal As New mFrmRptPrint
+                                Dim frmRpt As New mFrmRptPrint
                                 gintPrintType = 3
-                                strVal.ShowDialog()
+                                frmRpt.ShowDialog()
 
-                                strVal = Nothing
+                                frmRpt = Nothing
                             End If
                         Else
                             With gobjCommDB
