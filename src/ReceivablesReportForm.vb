@@ -1376,7 +1376,6 @@ Public Class ReceivablesReportForm
 
     Private Sub SubExcel_syori_Main()
 
-        Dim strFile As String
         Dim intStatus As Integer
 
         With gobjCommDB
@@ -1391,7 +1390,6 @@ Public Class ReceivablesReportForm
 
             .pfcCSV_Write_Main()
 
-            strFile = .mstrCSV_Write_File_Name
             intStatus = .mintCSV_Write_Status
         End With
 
@@ -1642,26 +1640,26 @@ Public Class ReceivablesReportForm
 
                 ' Codes are written as Double. Thirteen-digit codes fit exactly, because Double
                 ' holds every integer up to about 9.0e15.
-                .Cell(intRecCnt + 6, 0).SetValue(CDbl(CLng(ROW("KYAKUCD"))))
+                .Cell(intRecCnt + 6, 0).SetValue(CDbl(ROW("KYAKUCD")))
                 .Cell(intRecCnt + 6, 1).SetValue(CStr(ROW("KYAKUNM")))
 
-                .Cell(intRecCnt + 6, 2).SetValue(System.Convert.ToDouble(CDec(ROW("ZENZAN"))))
-                .Cell(intRecCnt + 6, 3).SetValue(System.Convert.ToDouble(CDec(ROW("URI"))))
-                .Cell(intRecCnt + 6, 4).SetValue(System.Convert.ToDouble(CDec(ROW("TAX"))))
+                .Cell(intRecCnt + 6, 2).SetValue(System.Convert.ToDouble(ROW("ZENZAN")))
+                .Cell(intRecCnt + 6, 3).SetValue(System.Convert.ToDouble(ROW("URI")))
+                .Cell(intRecCnt + 6, 4).SetValue(System.Convert.ToDouble(ROW("TAX")))
 
-                .Cell(intRecCnt + 6, 5).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_01"))))
-                .Cell(intRecCnt + 6, 6).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_02"))))
-                .Cell(intRecCnt + 6, 7).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_03"))))
-                .Cell(intRecCnt + 6, 8).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_04"))))
-                .Cell(intRecCnt + 6, 9).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_05"))))
-                .Cell(intRecCnt + 6, 10).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_06"))))
-                .Cell(intRecCnt + 6, 11).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_07"))))
-                .Cell(intRecCnt + 6, 12).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_08"))))
-                .Cell(intRecCnt + 6, 13).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_09"))))
-                .Cell(intRecCnt + 6, 14).SetValue(System.Convert.ToDouble(CDec(ROW("NYU_10"))))
+                .Cell(intRecCnt + 6, 5).SetValue(System.Convert.ToDouble(ROW("NYU_01")))
+                .Cell(intRecCnt + 6, 6).SetValue(System.Convert.ToDouble(ROW("NYU_02")))
+                .Cell(intRecCnt + 6, 7).SetValue(System.Convert.ToDouble(ROW("NYU_03")))
+                .Cell(intRecCnt + 6, 8).SetValue(System.Convert.ToDouble(ROW("NYU_04")))
+                .Cell(intRecCnt + 6, 9).SetValue(System.Convert.ToDouble(ROW("NYU_05")))
+                .Cell(intRecCnt + 6, 10).SetValue(System.Convert.ToDouble(ROW("NYU_06")))
+                .Cell(intRecCnt + 6, 11).SetValue(System.Convert.ToDouble(ROW("NYU_07")))
+                .Cell(intRecCnt + 6, 12).SetValue(System.Convert.ToDouble(ROW("NYU_08")))
+                .Cell(intRecCnt + 6, 13).SetValue(System.Convert.ToDouble(ROW("NYU_09")))
+                .Cell(intRecCnt + 6, 14).SetValue(System.Convert.ToDouble(ROW("NYU_10")))
 
                 .Cell(intRecCnt + 6, 15).SetValue(System.Convert.ToDouble(decNyukin))
-                .Cell(intRecCnt + 6, 16).SetValue(System.Convert.ToDouble(CDec(ROW("ZAN"))))
+                .Cell(intRecCnt + 6, 16).SetValue(System.Convert.ToDouble(ROW("ZAN")))
 
             Next
 
@@ -1738,7 +1736,6 @@ Public Class ReceivablesReportForm
 
         gobjCommDB.pfcCSV_Write_Main()
 
-        Dim strFile As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intStatus As Integer = gobjCommDB.mintCSV_Write_Status
 
         If intStatus = 0 Then
@@ -2385,11 +2382,8 @@ Public Class ReceivablesReportForm
     End Sub
     Private Sub Sub日付設定処理()
         Dim intDD As Integer
-        Dim intYYYYMM As Integer
 
         With gFrmプリント範囲
-            intYYYYMM = CInt(Replace(.txt年月From.Text, "/", ""))
-
             intDD = CInt(.txtレポートFrom.Text)
 
             Call subTxT日付to_Set(intDD)
@@ -2735,10 +2729,7 @@ Public Class ReceivablesReportForm
 
         Dim ROW As DataRow
 
-        Dim strTokui As String
         Dim strMSG As String
-
-        strTokui = Replace(gFrmプリント範囲.lbl得意先.Text, "*", "")
 
         Fnc実行条件チェック = True
 
@@ -2883,9 +2874,6 @@ Public Class ReceivablesReportForm
             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
         Else
 
-            Dim dtmSyori As DateTime = CDate(gintEndDate.ToString("0000/00/00"))
-            Dim zendate As DateTime = dtmSyori.AddMonths(-1)
-
             For Each tokuiItem As Tokui In tokuiList
 
                 ' gdtbTokui has a one-column key, so Find accepts the code alone. A customer that
@@ -2918,7 +2906,6 @@ Public Class ReceivablesReportForm
             .pfcCSV_Write_Main()
         End With
 
-        Dim strFile As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intStatus As Integer = gobjCommDB.mintCSV_Write_Status
 
         If intStatus = 0 Then
